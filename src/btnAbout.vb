@@ -1,0 +1,17 @@
+Public Class btnAbout
+    Inherits ESRI.ArcGIS.Desktop.AddIns.Button
+
+    Public Sub New()
+    End Sub
+
+    Protected Overrides Sub OnClick()
+        ' A new about box is built and shown modally on every click.
+        Dim objfrmAbout As frmAbout = New frmAbout
+        objfrmAbout.ShowDialog()
+    End Sub
+
+    Protected Overrides Sub OnUpdate()
+
+    End Sub
+
+End Class

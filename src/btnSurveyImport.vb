@@ -1,0 +1,16 @@
+Public Class btnSurveyImport
+    Inherits ESRI.ArcGIS.Desktop.AddIns.Button
+
+    Public Sub New()
+    End Sub
+
+    Protected Overrides Sub OnClick()
+        ' This call has no local Try/Catch.
+        Survey_Import()
+    End Sub
+
+    Protected Overrides Sub OnUpdate()
+
+    End Sub
+
+End Class
