@@ -378,9 +378,11 @@ Public Class clsVoiceRecorder
     End Sub
     Private m_FieldName As String = ""
     Private m_FilePath As String = ""
+    Private aWav As clsWAV = Nothing
 End Class
 
 Public Class clsWAV
+    Private Declare Ansi Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, ByVal lpstrReturnString As Text.StringBuilder, ByVal uReturnLength As Integer, ByVal hwndCallback As Integer) As Integer
     Private fName As String = "", flen As New Text.StringBuilder(255)
     Private a As New Text.StringBuilder(255)
 

@@ -6,6 +6,8 @@ Public Class clsForm
     Private m_RelativePathSpatialJoin As Boolean = False
     Private m_ToolGraphic As System.Drawing.Image = Nothing
     Private mouseClicked As Boolean = False
+    Private baseX As Integer
+    Private baseY As Integer
     Private m_DesignMode As Boolean = False
     Private m_ActiveControl As System.Windows.Forms.Control = Nothing
     Private m_TimeStamp As Date

@@ -46,6 +46,7 @@ Partial Public Class clsRealTime
     Private lastRefreshTime As DateTime = DateTime.Now
 
     Private GPSHasBeenOpened As Boolean = False
+    Private RecordingPoint As Boolean = False
 #End Region
 
 #Region "New"

@@ -46,6 +46,24 @@ Partial Public Class frmRealTimeProperties
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Draws the pan-zone outline preview in pbxPreview with the pen's colour at the width chosen in
+    ''' cboWidth.
+    ''' </summary>
+    Public Sub Graphic_Refresh()
+        Try
+            If IsNumeric(cboWidth.Text) Then m_Pen.Width = CSng(cboWidth.Text)
+            Dim aBitmap As New Bitmap(Math.Max(pbxPreview.Width, 1), Math.Max(pbxPreview.Height, 1))
+            Using g As Graphics = Graphics.FromImage(aBitmap)
+                g.Clear(Color.White)
+                If m_Pen.Width > 0 Then g.DrawRectangle(m_Pen, 8, 8, aBitmap.Width - 16, aBitmap.Height - 16)
+            End Using
+            pbxPreview.Image = aBitmap
+        Catch ex As Exception
+            Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod().Name, False)
+        End Try
+    End Sub
+
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
     End Sub

@@ -10,6 +10,22 @@ Imports System.Xml.Linq
 ''' </summary>
 Module modArcMapCode
     Public m_UpdatedStatusBar As Boolean = False
+    Public m_clsSurvey As clsSurvey = Nothing
+    Public m_frmSurveyEditor As frmSurveyEditor = Nothing
+    Public m_UpdateToolbarCombobox As Boolean = False
+    Public m_WorkspaceEdit As ESRI.ArcGIS.Geodatabase.IWorkspaceEdit = Nothing
+    Public m_ShapeDimension As Integer = 0
+    Public LockTheWindow As Boolean = False
+
+    Public Structure RECT
+        Public Left As Integer
+        Public Top As Integer
+        Public Right As Integer
+        Public Bottom As Integer
+    End Structure
+    Public Declare Function ClipCursor Lib "user32" (ByRef lpRect As RECT) As Integer
+    Public Declare Function GetDesktopWindow Lib "user32" () As Long
+    Public Declare Function GetWindowRect Lib "user32" (ByVal hWnd As Long, ByRef lpRect As RECT) As Integer
 
 #Region "Common Code"
     ''' <summary>
@@ -60,11 +76,11 @@ Module modArcMapCode
             Else
                 appFile = File.AppendText(aPath)
                 If precedingNewLine Then appFile.WriteLine("")
-                If timeStamp Then
-                    appFile.WriteLine(Now() & "." & DateTime.Now().Millisecond() & " - " & stringEntry)
-                Else
-                    appFile.WriteLine(stringEntry)
-                End If
+            End If
+            If timeStamp Then
+                appFile.WriteLine(Now() & "." & DateTime.Now().Millisecond() & " - " & stringEntry)
+            Else
+                appFile.WriteLine(stringEntry)
             End If
 
             appFile.Close()
