@@ -612,11 +612,12 @@ Public Class clsForm
     End Sub
 
     ''' <summary>
-    ''' In design mode or on a user close the close is cancelled. The form is hidden in every case,
-    ''' so the same instance stays around for reuse. Other close reasons in run mode go ahead.
+    ''' In design mode or on a user close of a modeless form the close is cancelled. The form is
+    ''' hidden in every case, so the same instance stays around for reuse. A modal form ends with its
+    ''' dialog result, which Mono reports as a user close.
     ''' </summary>
     Private Sub clsForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If m_DesignMode = True Or e.CloseReason = CloseReason.UserClosing Then e.Cancel = True
+        If m_DesignMode = True Or (e.CloseReason = CloseReason.UserClosing And Not Me.Modal) Then e.Cancel = True
         Me.Hide()
     End Sub
 

@@ -45,6 +45,8 @@ Public Module Support
             Folder = Path.Combine(Path.GetTempPath(), "fentanor-" & Guid.NewGuid().ToString("N"))
             CopyFolder(Path.Combine(root, "sample"), Folder)
             s_App = Host.Load(Path.Combine(Folder, "survey.mxd"))
+            s_App.Window.Show()
+            Pump(300)
         End If
         Return s_App
     End Function
@@ -96,6 +98,36 @@ Public Module Support
             Application.DoEvents()
             Thread.Sleep(10)
         Loop
+    End Sub
+
+    ''' <summary>
+    ''' Makes the survey current and chooses formName in the toolbar's combo box, as a user does.
+    ''' </summary>
+    Public Sub Choose(survey As clsSurvey, formName As String)
+        m_clsSurvey = survey
+        m_UpdateToolbarCombobox = True
+        Dim combo = CType(App().Commands(FentaNor.My.ThisAddIn.IDs.cboActiveSurvey).Command, cboActiveSurvey)
+        combo.HostUpdate()
+        combo.HostSelChange(combo.Items.First(Function(i) i.Caption = formName).Cookie)
+    End Sub
+
+    ''' <summary>The map view's pixel of a map location.</summary>
+    Public Function Pixel(x As Double, y As Double) As Drawing.Point
+        Dim p As IPoint = New ESRI.ArcGIS.Geometry.Point
+        p.PutCoords(x, y)
+        Dim px, py As Integer
+        CType(FentaNor.My.ArcMap.Document.FocusMap, ESRI.ArcGIS.Carto.IActiveView).ScreenDisplay.DisplayTransformation.FromMapPoint(p, px, py)
+        Return New Drawing.Point(px, py)
+    End Function
+
+    ''' <summary>Presses the mouse on the map view with the tool of the given id.</summary>
+    Public Sub ClickTool(toolId As String, at As Drawing.Point)
+        CType(App().Commands(toolId).Command, ESRI.ArcGIS.Desktop.AddIns.Tool).HostMouseDown(New ESRI.ArcGIS.Desktop.AddIns.Tool.MouseEventArgs(MouseButtons.Left, at.X, at.Y, 0))
+    End Sub
+
+    ''' <summary>Raises a protected event method of a control, as the window system would.</summary>
+    Public Sub Raise(control As Control, method As String, args As EventArgs)
+        GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(control, {args})
     End Sub
 
     Public Function Rows(featureClass As IFeatureClass) As List(Of IFeature)

@@ -1,0 +1,124 @@
+' Jobs 2, 3, 4, 13: the survey's XML, the editor's field binding, import, export and backup.
+Public Class SurveyTests
+
+    Private Shared Function NewSurvey() As clsSurvey
+        Dim survey As New clsSurvey
+        Dim form = survey.Form_AddNew()
+        form.FeatureClassPath = "survey.gdb\observations"
+        form.RelativePath = True
+        form.Controls.Add(New clsTextbox With {.FieldName = "Notes", .DefaultValue = "none"})
+        form.Controls.Add(New clsCombobox With {.FieldName = "Habitat"})
+        survey.RealTime.PanZonePct = "80"
+        survey.RealTime.AutoStartLog = "False"
+        Return survey
+    End Function
+
+    <Fact>
+    Public Sub XmlRoundTripKeepsFormsControlsAndRealTime()
+        OnUi(Sub()
+                 App()
+                 Dim copy As New clsSurvey(NewSurvey().XMLElement())
+                 Dim form = copy.Form("Form1")
+                 Assert.Equal("survey.gdb\observations", form.FeatureClassPath)
+                 Assert.True(form.RelativePath)
+                 Assert.Equal("Notes", form.Controls.OfType(Of clsTextbox).Single().FieldName)
+                 Assert.Equal("none", form.Controls.OfType(Of clsTextbox).Single().DefaultValue)
+                 Assert.Equal("Habitat", form.Controls.OfType(Of clsCombobox).Single().FieldName)
+                 Assert.Equal({"COUNT:", "ID:", "SPECIES:", "xxx"}, form.Controls.OfType(Of clsLabel).Select(Function(l) l.Text).OrderBy(Function(t) t, StringComparer.Ordinal))
+                 Assert.Equal(2, form.Controls.OfType(Of clsListbox).Count)
+                 Assert.Equal("80", copy.RealTime.PanZonePct)
+                 Assert.Equal("False", copy.RealTime.AutoStartLog)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BindingAControlToADomainFieldFillsAndLimitsIt()
+        OnUi(Sub()
+                 App()
+                 Dim form = NewSurvey().Form("Form1")
+                 Dim combo = form.Controls.OfType(Of clsCombobox).Single()
+                 form.ActiveControl_Survey = combo
+                 form.LoadActiveControl("Habitat", Nothing, True)
+                 Assert.Equal({"Forest", "Meadow", "Wetland", "Urban"}, combo.Items.Cast(Of ValueDescriptionPair).Select(Function(p) p.Description))
+
+                 Dim box As New clsTextbox
+                 form.Controls.Add(box)
+                 form.LoadActiveControl("Count", box, True)
+                 Assert.Equal(0.0, box.ValueRangeMin)
+                 Assert.Equal(100.0, box.ValueRangeMax)
+                 Assert.Equal("1", box.DefaultValue.ToString)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AFormWhosePathDoesNotOpenHasNoFeatureClass()
+        OnUi(Sub()
+                 App()
+                 Dim form As New clsForm("Lost")
+                 Assert.Null(form.FeatureClass)
+                 form.FeatureClassPath = "survey.gdb\missing"
+                 Assert.Null(form.FeatureClass)
+                 form.FeatureClassPath = "nowhere.gdb\observations"
+                 Assert.Null(form.FeatureClass)
+                 form.FeatureClassPath = "survey.gdb\observations"
+                 Assert.NotNull(form.FeatureClass)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ImportMergesThePickedFormsAndRenamesAClash()
+        OnUi(Sub()
+                 App()
+                 Dim source = NewSurvey()
+                 source.Form_AddNew()
+                 Dim element = source.XMLElement()
+                 Dim target As New clsSurvey
+                 target.Form_AddNew()
+                 target.RealTime.PanZonePct = "60"
+                 Answering(Sub() target.ParseFromXML(element, False),
+                           Sub(f)
+                               Dim list = CType(f, frmImportSurvey).ListBox1
+                               Assert.Equal({"RealTime Properties", "Form1", "Form2"}, list.Items.Cast(Of String))
+                               list.SetSelected(0, True)
+                               list.SetSelected(1, True)
+                               f.DialogResult = DialogResult.OK
+                           End Sub)
+                 Assert.Equal({"Form1", "Form11"}, target.Forms.Cast(Of clsForm).Select(Function(f) f.Text))
+                 Assert.Equal("survey.gdb\observations", target.Form("Form11").FeatureClassPath)
+                 Assert.Equal("80", target.RealTime.PanZonePct)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ACancelledImportChangesNothing()
+        OnUi(Sub()
+                 App()
+                 Dim element = NewSurvey().XMLElement()
+                 Dim target As New clsSurvey
+                 Answering(Sub() target.ParseFromXML(element, False),
+                           Sub(f)
+                               CType(f, frmImportSurvey).ListBox1.SetSelected(1, True)
+                               f.DialogResult = DialogResult.Cancel
+                           End Sub)
+                 Assert.Equal(0, target.Forms.Count)
+                 Assert.Equal("90", target.RealTime.PanZonePct)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BackupCopiesEachWorkspaceAndItsVoiceFolder()
+        OnUi(Sub()
+                 App()
+                 Directory.CreateDirectory(Path.Combine(Folder, "voice"))
+                 File.WriteAllText(Path.Combine(Folder, "voice", "note.wav"), "")
+                 m_clsSurvey = NewSurvey()
+                 Dim seen = Answering(AddressOf Survey_Backup)
+                 Dim lines = seen.Single().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                 Assert.Equal("Saved Survey Data To:", lines(0))
+                 Dim gdbCopy = lines(1).Trim(), voiceCopy = lines(2).Trim()
+                 Assert.Matches("survey_\d{8}_\d{6}\.gdb$", gdbCopy)
+                 Assert.True(File.Exists(gdbCopy.Replace("\", "/") & "/observations.xml"))
+                 Assert.True(File.Exists(voiceCopy.Replace("\", "/") & "/note.wav"))
+             End Sub)
+    End Sub
+End Class
