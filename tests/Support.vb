@@ -44,6 +44,10 @@ Public Module Support
             Dim root = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Support).Assembly.Location), ".."))
             Folder = Path.Combine(Path.GetTempPath(), "fentanor-" & Guid.NewGuid().ToString("N"))
             CopyFolder(Path.Combine(root, "sample"), Folder)
+            ' The GPS replays one position in the middle of the sample's view for ten minutes.
+            Dim track = Path.Combine(Folder, "track.txt")
+            File.WriteAllLines(track, Enumerable.Repeat("10.735 59.92", 600))
+            Environment.SetEnvironmentVariable("GPS_REPLAY", track)
             s_App = Host.Load(Path.Combine(Folder, "survey.mxd"))
             s_App.Window.Show()
             Pump(300)

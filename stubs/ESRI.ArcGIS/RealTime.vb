@@ -65,7 +65,24 @@ Namespace ESRI.ArcGIS.Carto
         Private m_Status As esriGpsConnectionStatus = esriGpsConnectionStatus.esriGpsConnectionStatusNoDevice
 
         Public Event PositionUpdated As IRealTimeFeedEvents_PositionUpdatedEventHandler Implements IRealTimeFeedEvents_Event.PositionUpdated
-        Public Event ConnectionStatusUpdated As IRealTimeFeedEvents_ConnectionStatusUpdatedEventHandler Implements IRealTimeFeedEvents_Event.ConnectionStatusUpdated
+        Private ReadOnly m_StatusHandlers As New List(Of IRealTimeFeedEvents_ConnectionStatusUpdatedEventHandler)
+        Private ReadOnly m_Untold As New List(Of IRealTimeFeedEvents_ConnectionStatusUpdatedEventHandler)
+
+        ' A listener that joins while the connection is open is told so on the next tick.
+        Public Custom Event ConnectionStatusUpdated As IRealTimeFeedEvents_ConnectionStatusUpdatedEventHandler Implements IRealTimeFeedEvents_Event.ConnectionStatusUpdated
+            AddHandler(value As IRealTimeFeedEvents_ConnectionStatusUpdatedEventHandler)
+                m_StatusHandlers.Add(value)
+                m_Untold.Add(value)
+            End AddHandler
+            RemoveHandler(value As IRealTimeFeedEvents_ConnectionStatusUpdatedEventHandler)
+                m_StatusHandlers.Remove(value)
+                m_Untold.Remove(value)
+            End RemoveHandler
+            RaiseEvent(status As esriGpsConnectionStatus)
+                m_Untold.Clear()
+                m_StatusHandlers.ToList().ForEach(Sub(h) h(status))
+            End RaiseEvent
+        End Event
 
         Friend Sub New()
             Dim replay = Environment.GetEnvironmentVariable("GPS_REPLAY")
@@ -89,16 +106,17 @@ Namespace ESRI.ArcGIS.Carto
         End Property
 
         ' The first tick opens the connection; each tick reports the next line; the last position
-        ' stays current when the file ends.
+        ' stays current when the file ends, and the connection stays open.
         Private Sub m_Timer_Tick(sender As Object, e As EventArgs) Handles m_Timer.Tick
             If m_Status <> esriGpsConnectionStatus.esriGpsConnectionStatusSerialOpen Then
                 m_Status = esriGpsConnectionStatus.esriGpsConnectionStatusSerialOpen
                 RaiseEvent ConnectionStatusUpdated(m_Status)
             End If
-            If m_Lines.Count = 0 Then
-                m_Timer.Stop()
-                Return
-            End If
+            For Each h In m_Untold.ToList()
+                m_Untold.Remove(h)
+                h(m_Status)
+            Next
+            If m_Lines.Count = 0 Then Return
             Dim xy = m_Lines.Dequeue().Split(New Char() {" "c, ControlChars.Tab, ","c}, StringSplitOptions.RemoveEmptyEntries)
             m_Position.longitude = Double.Parse(xy(0), CultureInfo.InvariantCulture)
             m_Position.latitude = Double.Parse(xy(1), CultureInfo.InvariantCulture)
