@@ -636,6 +636,8 @@ Public Class clsForm
     Private Sub clsForm_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
         Try
             If Me.Visible = True Then
+                ' Mono's ShowDialog disables every open form, this one too once it has been shown.
+                If Me.Modal Then Me.Enabled = True
                 Form_SetListeners()
                 If m_DesignMode = True Then
                     m_frmSurveyEditor.SplitContainer1.Panel2Collapsed = False

@@ -33,9 +33,9 @@ Public Class frmSurveyEditor
             'Add any new forms to the listbox
             For Each frm In m_clsSurvey.Forms
                 intIndex = lbxForms.Items.Add(frm.Text)
-
-                If frm Is m_clsSurvey.ActiveForm Then intSelectedIndex = intIndex
             Next
+            ' The list is sorted, so a form added after the active one can move it: it is found by name.
+            If Not m_clsSurvey.ActiveForm Is Nothing Then intSelectedIndex = Math.Max(0, lbxForms.Items.IndexOf(m_clsSurvey.ActiveForm.Text))
 
             ' After Clear nothing is selected, so this always raises SelectedIndexChanged, which
             ' shows the form.
@@ -636,6 +636,8 @@ Public Class frmSurveyEditor
 
             'Update the name in the listbox
             lbxForms.Items.Item(lbxForms.SelectedIndex) = str
+            ' Mono re-sorts the list here but keeps the selected index, so the name is selected again.
+            lbxForms.SelectedItem = str
         Catch ex As Exception
             Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod.Name, False)
         End Try

@@ -111,6 +111,42 @@ Public Class CollectTests
     End Sub
 
     <Fact>
+    Public Sub AFormShownBeforeOpensEnabled()
+        OnUi(Sub()
+                 App()
+                 Choose(Survey(), "Points")
+                 m_clsSurvey.ActiveForm.Show()
+                 m_clsSurvey.ActiveForm.Hide()
+                 Dim enabled As Boolean
+                 Dim seen = Answering(Sub() ClickTool(FentaNor.My.ThisAddIn.IDs.toolCollectData, Pixel(10.73, 59.9)),
+                           Sub(f)
+                               enabled = f.Enabled
+                               f.DialogResult = DialogResult.Cancel
+                           End Sub)
+                 Assert.Equal({"Points"}, seen)
+                 Assert.True(enabled)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheEditToolMissesAShapeWhenOnlyItsBoxIsClicked()
+        OnUi(Sub()
+                 App()
+                 Choose(Survey(), "Zones")
+                 Dim triangle As IPointCollection = New ESRI.ArcGIS.Geometry.Polygon With {.SpatialReference = FentaNor.My.ArcMap.Document.FocusMap.SpatialReference}
+                 For Each c In {(10.78, 59.93), (10.79, 59.93), (10.79, 59.94)}
+                     Dim p As IPoint = New ESRI.ArcGIS.Geometry.Point
+                     p.PutCoords(c.Item1, c.Item2)
+                     triangle.AddPoint(p)
+                 Next
+                 Assert.Equal({"Zones"}, Answering(Sub() Feature_AddNew(CType(triangle, IGeometry)), Sub(f) f.DialogResult = DialogResult.OK))
+                 Dim edit = FentaNor.My.ThisAddIn.IDs.toolEditData
+                 Assert.Empty(Answering(Sub() ClickTool(edit, Pixel(10.782, 59.938))))
+                 Assert.Equal({"Zones"}, Answering(Sub() ClickTool(edit, Pixel(10.788, 59.932)), Sub(f) f.DialogResult = DialogResult.Cancel))
+             End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AnEmptyShapeIsRefused()
         OnUi(Sub()
                  App()

@@ -106,6 +106,30 @@ Public Class SurveyTests
     End Sub
 
     <Fact>
+    Public Sub TheEditorListFollowsARenameAndKeepsTheActiveFormWhenShownAgain()
+        OnUi(Sub()
+                 App()
+                 m_clsSurvey = New clsSurvey
+                 m_clsSurvey.Form_AddNew()
+                 m_clsSurvey.Form_AddNew()
+                 Dim editor As New frmSurveyEditor
+                 m_frmSurveyEditor = editor
+                 editor.Show()
+                 editor.lbxForms.SelectedItem = "Form2"
+                 editor.tbxFrmName.Text = "A"
+                 Raise(editor.tbxFrmName, "OnLeave", EventArgs.Empty)
+                 Assert.Equal({"A", "Form1"}, editor.lbxForms.Items.Cast(Of String))
+                 Assert.Equal("A", editor.lbxForms.SelectedItem)
+                 editor.lbxForms.SelectedItem = "Form1"
+                 editor.Close()
+                 editor.Show()
+                 Assert.Equal("Form1", editor.lbxForms.SelectedItem)
+                 Assert.Same(m_clsSurvey.Form("Form1"), m_clsSurvey.ActiveForm)
+                 editor.Close()
+             End Sub)
+    End Sub
+
+    <Fact>
     Public Sub BackupCopiesEachWorkspaceAndItsVoiceFolder()
         OnUi(Sub()
                  App()

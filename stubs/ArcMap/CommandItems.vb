@@ -55,9 +55,10 @@ Public Class HostItem
         End Get
         Set(value As Object)
             m_Face = value
+            ' The caption stays beside the picture: the add-in's missing art is blank here.
             If TypeOf value Is Image Then
                 Control.Image = CType(value, Image)
-                Control.DisplayStyle = ToolStripItemDisplayStyle.Image
+                Control.DisplayStyle = ToolStripItemDisplayStyle.ImageAndText
             End If
         End Set
     End Property

@@ -186,14 +186,22 @@ Namespace ESRI.ArcGIS.Geometry
             Return result
         End Function
 
-        ' Envelopes overlap; a point must also fall inside a polygon.
+        ' The shapes meet: a vertex of one lies inside or on the other, or two edges cross.
         Friend Shared Function Intersects(a As IGeometry, b As IGeometry) As Boolean
             Dim ea = a.Envelope, eb = b.Envelope
             If ea.IsEmpty OrElse eb.IsEmpty Then Return False
             If ea.XMin > eb.XMax OrElse eb.XMin > ea.XMax OrElse ea.YMin > eb.YMax OrElse eb.YMin > ea.YMax Then Return False
-            If TypeOf a Is Point AndAlso TypeOf b Is Polygon Then Return Inside(b, CType(a, Point).X, CType(a, Point).Y)
-            If TypeOf b Is Point AndAlso TypeOf a Is Polygon Then Return Inside(a, CType(b, Point).X, CType(b, Point).Y)
-            Return True
+            Dim ga = CType(a, GeometryBase), gb = CType(b, GeometryBase)
+            If ga.Vertices().Any(Function(p) Inside(b, p.X, p.Y)) OrElse gb.Vertices().Any(Function(p) Inside(a, p.X, p.Y)) Then Return True
+            If VertexDistance(ga, gb) < 0.000000000001 OrElse VertexDistance(gb, ga) < 0.000000000001 Then Return True
+            Dim side = Function(p As IPoint, q As IPoint, r As IPoint) Math.Sign((q.X - p.X) * (r.Y - p.Y) - (q.Y - p.Y) * (r.X - p.X))
+            Return Edges(ga).Any(Function(s) Edges(gb).Any(Function(t) side(s(0), s(1), t(0)) * side(s(0), s(1), t(1)) < 0 AndAlso side(t(0), t(1), s(0)) * side(t(0), t(1), s(1)) < 0))
+        End Function
+
+        ' The outline's edges, a ring closed.
+        Private Shared Function Edges(g As GeometryBase) As List(Of IPoint())
+            Dim v = g.Vertices(), n = If(g.Dimension = esriGeometryDimension.esriGeometry2Dimension AndAlso v.Count > 2, v.Count, v.Count - 1)
+            Return Enumerable.Range(0, Math.Max(0, n)).Select(Function(i) New IPoint() {v(i), v((i + 1) Mod v.Count)}).ToList()
         End Function
     End Class
 
