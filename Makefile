@@ -8,7 +8,7 @@ build:
 	dotnet build tests/FentaNor.Tests.vbproj -v q -nologo
 
 test: build
-	xvfb-run -a mono $(XUNIT) build/FentaNor.Tests.dll -parallel none -noshadow -noappdomain
+	xvfb-run -a -e /dev/stderr mono $(XUNIT) build/FentaNor.Tests.dll -parallel none -noshadow -noappdomain
 
 run: build
 	cp -rn sample build/
