@@ -38,6 +38,13 @@ Public Class CollectTests
                  Assert.Same(survey.ActiveForm.ToolGraphic, App().Commands(FentaNor.My.ThisAddIn.IDs.toolCollectData).FaceID)
                  Choose(survey, "Points")
                  Assert.Equal(0, m_ShapeDimension)
+                 Dim editor As New frmSurveyEditor
+                 m_frmSurveyEditor = editor
+                 editor.Show()
+                 editor.lbxForms.SelectedItem = "Zones"
+                 editor.Close()
+                 App().Commands(FentaNor.My.ThisAddIn.IDs.cboActiveSurvey).Command.HostUpdate()
+                 Assert.Equal(2, m_ShapeDimension)
              End Sub)
     End Sub
 

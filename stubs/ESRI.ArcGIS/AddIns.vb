@@ -145,9 +145,11 @@ Namespace ESRI.ArcGIS.Desktop.AddIns
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
 
+        ' A selection made in code is a selection change too.
         Public Sub [Select](cookie As Integer)
             _Selected = cookie
             RaiseEvent Changed(Me, EventArgs.Empty)
+            OnSelChange(cookie)
         End Sub
 
         Public Function GetItem(cookie As Integer) As Item
