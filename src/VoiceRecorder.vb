@@ -35,9 +35,9 @@ Public Class clsVoiceRecorder
             e.Add(New XAttribute("top", Me.Top))
             e.Add(New XAttribute("width", Me.Width))
             e.Add(New XAttribute("height", Me.Height))
-            ' Only the known-colour name is stored, so ParseFromXML can rebuild it with
-            ' Color.FromName.
-            e.Add(New XAttribute("color", Me.ForeColor.ToKnownColor.ToString))
+            ' The HTML name or #RRGGBB value is stored, so ParseFromXML can rebuild it with
+            ' ColorTranslator.
+            e.Add(New XAttribute("color", ColorTranslator.ToHtml(Me.ForeColor)))
             Dim FontConverter = ComponentModel.TypeDescriptor.GetConverter(GetType(Font))
             e.Add(New XAttribute("font", FontConverter.ConvertToString(Me.Font)))
             e.Add(New XAttribute("fieldName", m_FieldName))
@@ -57,7 +57,7 @@ Public Class clsVoiceRecorder
             If e.Attribute("top") IsNot Nothing Then Me.Top = e.Attribute("top").Value
             If e.Attribute("width") IsNot Nothing Then Me.Width = e.Attribute("width").Value
             If e.Attribute("height") IsNot Nothing Then Me.Height = e.Attribute("height").Value
-            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = Color.FromName(e.Attribute("color").Value)
+            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
             Dim FontConverter = ComponentModel.TypeDescriptor.GetConverter(GetType(Font))
             If e.Attribute("font") IsNot Nothing Then Me.Font = FontConverter.ConvertFromString(e.Attribute("font").Value)
             If e.Attribute("fieldName") IsNot Nothing Then m_FieldName = e.Attribute("fieldName").Value
@@ -270,7 +270,8 @@ Public Class clsVoiceRecorder
     End Sub
 
     ''' <summary>
-    ''' Returns False when there is no device or when the recording was shorter than one second.
+    ''' Returns False when there is no device, when the recording was shorter than one second, or
+    ''' when it could not be saved.
     ''' </summary>
     Public Function Audio_Stop() As Boolean
         Try
@@ -295,7 +296,12 @@ Public Class clsVoiceRecorder
                 While (Microsoft.VisualBasic.Timer - Start < 1)
                     Application.DoEvents()
                 End While
-                aWav.WAVStopRecord()
+                ' A recording that could not be saved gets the double beep and a False result.
+                If Not aWav.WAVStopRecord() Then
+                    My.Computer.Audio.Play(My.Resources.beepbeep, AudioPlayMode.Background)
+                    Audio_Stop = False
+                    Exit Function
+                End If
                 My.Computer.Audio.Play(My.Resources.beep2, AudioPlayMode.Background)
             Else
                 aWav.WAVStop()
@@ -343,14 +349,14 @@ Public Class clsVoiceRecorder
 
     ''' <summary>
     ''' Fires once per second. While recording, the slider maximum counts elapsed seconds, and
-    ''' reaching 60 ends the recording and hides the control.
+    ''' reaching 60 or more ends the recording and hides the control.
     ''' </summary>
     Private Sub tmrAudio_Timer()
         Try
             If aWav.WAVStatus.StartsWith("recording") Then
                 sldrAudio.Maximum += 1
                 lblTime.Text = (sldrAudio.Maximum).ToString
-                If sldrAudio.Maximum = 60 Then
+                If sldrAudio.Maximum >= 60 Then
                     Audio_Stop()
                     Me.Hide()
                 End If
@@ -464,7 +470,9 @@ Public Class clsWAV
     End Function
 
     Public Function WAVStopRecord() As Boolean
+        ' MCI answers 0 when the file was saved.
         i = mciSendString("save voice1 """ & fName & """", Nothing, 0, 0)
+        Return i = 0
     End Function
 
     Public Function WAVLength() As Long

@@ -5,9 +5,10 @@ Public Class btnAbout
     End Sub
 
     Protected Overrides Sub OnClick()
-        ' A new about box is built and shown modally on every click.
+        ' A new about box is built and shown modally on every click, and disposed when it closes.
         Dim objfrmAbout As frmAbout = New frmAbout
         objfrmAbout.ShowDialog()
+        objfrmAbout.Dispose()
     End Sub
 
     Protected Overrides Sub OnUpdate()

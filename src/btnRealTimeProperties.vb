@@ -30,6 +30,8 @@ Public Class btnRealTimeProperties
                 pClsSurvey.AutoStartLog = pForm.cbxAutoStartLog.Checked.ToString
                 pClsSurvey.PanWindow_Set(Nothing)
             End If
+            pForm.Pen.Dispose()
+            pForm.Dispose()
             pClsSurvey = Nothing
 
         Catch ex As Exception

@@ -43,9 +43,9 @@ Public Class clsButton
             e.Add(New XAttribute("top", Me.Top))
             e.Add(New XAttribute("width", Me.Width))
             e.Add(New XAttribute("height", Me.Height))
-            ' Only named colours survive a reload, because ParseFromXML reads this name back with
-            ' Color.FromName.
-            e.Add(New XAttribute("color", Me.ForeColor.ToKnownColor.ToString))
+            ' The HTML name or #RRGGBB value is stored, and ParseFromXML reads it back with
+            ' ColorTranslator.
+            e.Add(New XAttribute("color", ColorTranslator.ToHtml(Me.ForeColor)))
             ' The font is written as the converter's string, and ParseFromXML reads it back with
             ' the same converter.
             Dim tc As TypeConverter = TypeDescriptor.GetConverter(GetType(Font))
@@ -67,7 +67,7 @@ Public Class clsButton
             If e.Attribute("top") IsNot Nothing Then Me.Top = e.Attribute("top").Value
             If e.Attribute("width") IsNot Nothing Then Me.Width = e.Attribute("width").Value
             If e.Attribute("height") IsNot Nothing Then Me.Height = e.Attribute("height").Value
-            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = Drawing.Color.FromName(e.Attribute("color").Value)
+            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
 
             Dim tc As TypeConverter = TypeDescriptor.GetConverter(GetType(Font))
             If e.Attribute("font") IsNot Nothing Then Me.Font = tc.ConvertFromString(e.Attribute("font").Value)

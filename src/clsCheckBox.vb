@@ -67,7 +67,7 @@ Public Class clsCheckbox
             e.Add(New XAttribute("text", Me.Text))
             e.Add(New XAttribute("left", Me.Left))
             e.Add(New XAttribute("top", Me.Top))
-            e.Add(New XAttribute("color", Me.ForeColor.ToKnownColor.ToString))
+            e.Add(New XAttribute("color", ColorTranslator.ToHtml(Me.ForeColor)))
             Dim tc As TypeConverter = TypeDescriptor.GetConverter(GetType(Font))
             e.Add(New XAttribute("font", tc.ConvertToString(Me.Font)))
             ' An empty string is written when no field is linked.
@@ -84,7 +84,7 @@ Public Class clsCheckbox
             If e.Attribute("text") IsNot Nothing Then Me.Text = e.Attribute("text").Value
             If e.Attribute("left") IsNot Nothing Then Me.Left = e.Attribute("left").Value
             If e.Attribute("top") IsNot Nothing Then Me.Top = e.Attribute("top").Value
-            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = Drawing.Color.FromName(e.Attribute("color").Value)
+            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
             Dim tc As TypeConverter = TypeDescriptor.GetConverter(GetType(Font))
             If e.Attribute("font") IsNot Nothing Then Me.Font = tc.ConvertFromString(e.Attribute("font").Value)
             ' Without this attribute the check box stays unlinked (empty field name).

@@ -67,10 +67,11 @@ Public Class clsCombobox
             e.Add(New XAttribute("left", Me.Left))
             e.Add(New XAttribute("top", Me.Top))
             e.Add(New XAttribute("width", Me.Width))
-            e.Add(New XAttribute("color", Me.ForeColor.ToKnownColor.ToString))
+            e.Add(New XAttribute("color", ColorTranslator.ToHtml(Me.ForeColor)))
             Dim tc As TypeConverter = TypeDescriptor.GetConverter(GetType(Font))
             e.Add(New XAttribute("font", tc.ConvertToString(Me.Font)))
             e.Add(New XAttribute("fieldName", m_FieldName))
+            e.Add(New XAttribute("defaultValue", m_DefaultValue))
             Return e
         Catch ex As Exception
             Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod.Name, False)
@@ -83,10 +84,11 @@ Public Class clsCombobox
             If e.Attribute("left") IsNot Nothing Then Me.Left = e.Attribute("left").Value
             If e.Attribute("top") IsNot Nothing Then Me.Top = e.Attribute("top").Value
             If e.Attribute("width") IsNot Nothing Then Me.Width = e.Attribute("width").Value
-            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = Drawing.Color.FromName(e.Attribute("color").Value)
+            If e.Attribute("color") IsNot Nothing Then Me.ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
             Dim tc As TypeConverter = TypeDescriptor.GetConverter(GetType(Font))
             If e.Attribute("font") IsNot Nothing Then Me.Font = tc.ConvertFromString(e.Attribute("font").Value)
             If e.Attribute("fieldName") IsNot Nothing Then m_FieldName = e.Attribute("fieldName").Value
+            If e.Attribute("defaultValue") IsNot Nothing Then m_DefaultValue = e.Attribute("defaultValue").Value
         Catch ex As Exception
             Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod.Name, False)
         End Try

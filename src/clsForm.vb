@@ -65,9 +65,9 @@ Public Class clsForm
                         aButton.Add(New System.Xml.Linq.XAttribute("top", aControl.Top))
                         aButton.Add(New System.Xml.Linq.XAttribute("width", aControl.Width))
                         aButton.Add(New System.Xml.Linq.XAttribute("height", aControl.Height))
-                        ' The colour is saved as its known-colour name and read back with
-                        ' Color.FromName.
-                        aButton.Add(New System.Xml.Linq.XAttribute("color", aControl.ForeColor.ToKnownColor.ToString))
+                        ' The colour is saved as its HTML name or #RRGGBB value and read back
+                        ' with ColorTranslator.
+                        aButton.Add(New System.Xml.Linq.XAttribute("color", System.Drawing.ColorTranslator.ToHtml(aControl.ForeColor)))
                         Dim aConverter As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
                         aButton.Add(New System.Xml.Linq.XAttribute("font", aConverter.ConvertToString(aControl.Font)))
                         anElement.Add(aButton)
@@ -135,7 +135,7 @@ Public Class clsForm
                             If Not aElement.Attribute("top") Is Nothing Then aControl.Top = aElement.Attribute("top").Value
                             If Not aElement.Attribute("width") Is Nothing Then aControl.Width = aElement.Attribute("width").Value
                             If Not aElement.Attribute("height") Is Nothing Then aControl.Height = aElement.Attribute("height").Value
-                            If Not aElement.Attribute("color") Is Nothing Then aControl.ForeColor = System.Drawing.Color.FromName(aElement.Attribute("color").Value)
+                            If Not aElement.Attribute("color") Is Nothing Then aControl.ForeColor = System.Drawing.ColorTranslator.FromHtml(aElement.Attribute("color").Value)
                             Dim aConverter As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
                             If Not aElement.Attribute("font") Is Nothing Then aControl.Font = CType(aConverter.ConvertFromString(aElement.Attribute("font").Value), System.Drawing.Font)
                         End If
@@ -920,8 +920,8 @@ Public Class clsForm
                 aControl.Top = aControl.Top - aTop + 2 * iSpace
             Next
             For Each aControl As Windows.Forms.Control In gb.Controls
-                If aControl.Right > iRight Then iRight = aControl.Right + iSpace
-                If aControl.Bottom > iBottom Then iBottom = aControl.Bottom + iSpace
+                If aControl.Right + iSpace > iRight Then iRight = aControl.Right + iSpace
+                If aControl.Bottom + iSpace > iBottom Then iBottom = aControl.Bottom + iSpace
             Next
             gb.Width = iRight + iSpace
             gb.Height = iBottom + iSpace

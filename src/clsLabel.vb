@@ -47,9 +47,9 @@ Public Class clsLabel
             aLabel.Add(New XAttribute("top", MyBase.Top))
             aLabel.Add(New XAttribute("width", MyBase.Width))
             aLabel.Add(New XAttribute("height", MyBase.Height))
-            ' Only known colours keep their name. ParseFromXML turns the name back into a
-            ' colour with Color.FromName.
-            aLabel.Add(New XAttribute("color", MyBase.ForeColor.ToKnownColor.ToString))
+            ' The colour is stored as its HTML name or #RRGGBB value. ParseFromXML turns it back
+            ' into a colour with ColorTranslator.
+            aLabel.Add(New XAttribute("color", ColorTranslator.ToHtml(MyBase.ForeColor)))
             ' The font is written as the Font type converter's string, and ParseFromXML reads
             ' it back with the same converter.
             Dim sc As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
@@ -84,7 +84,7 @@ Public Class clsLabel
                 MyBase.Height = CInt(e.Attribute("height").Value)
             End If
             If e.Attribute("color") IsNot Nothing Then
-                MyBase.ForeColor = Color.FromName(e.Attribute("color").Value)
+                MyBase.ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
             End If
             Dim sc As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
             If e.Attribute("font") IsNot Nothing Then

@@ -61,7 +61,7 @@ Public Class clsListbox
             aListbox.Add(New XAttribute("top", MyBase.Top))
             aListbox.Add(New XAttribute("width", MyBase.Width))
             aListbox.Add(New XAttribute("height", MyBase.Height))
-            aListbox.Add(New XAttribute("color", ForeColor.ToKnownColor.ToString))
+            aListbox.Add(New XAttribute("color", ColorTranslator.ToHtml(ForeColor)))
             Dim sc As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
             aListbox.Add(New XAttribute("font", sc.ConvertToString(Font)))
             aListbox.Add(New XAttribute("fieldName", m_FieldName))
@@ -92,7 +92,7 @@ Public Class clsListbox
                 MyBase.Height = CInt(e.Attribute("height").Value)
             End If
             If e.Attribute("color") IsNot Nothing Then
-                ForeColor = Color.FromName(e.Attribute("color").Value)
+                ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
             End If
             Dim sc As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
             If e.Attribute("font") IsNot Nothing Then

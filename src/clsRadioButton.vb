@@ -74,8 +74,8 @@ Public Class clsRadioButton
                 aRadioButton.Add(New XAttribute("top", Top))
             End If
             ' Width and height are not saved, because AutoSize sizes the button to its text.
-            ' Only known colours keep their name.
-            aRadioButton.Add(New XAttribute("color", ForeColor.ToKnownColor.ToString))
+            ' The colour is stored as its HTML name or #RRGGBB value.
+            aRadioButton.Add(New XAttribute("color", ColorTranslator.ToHtml(ForeColor)))
             Dim sc As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
             aRadioButton.Add(New XAttribute("font", sc.ConvertToString(Font)))
             aRadioButton.Add(New XAttribute("fieldName", m_FieldName))
@@ -103,7 +103,7 @@ Public Class clsRadioButton
                 Top = CInt(e.Attribute("top").Value)
             End If
             If e.Attribute("color") IsNot Nothing Then
-                ForeColor = Color.FromName(e.Attribute("color").Value)
+                ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
             End If
             Dim sc As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
             If e.Attribute("font") IsNot Nothing Then

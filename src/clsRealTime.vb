@@ -229,7 +229,7 @@ Partial Public Class clsRealTime
             End With
 
         Catch ex As Exception
-
+            Call Error_Catch(ex, Reflection.MethodBase.GetCurrentMethod.Name, False)
         End Try
     End Sub
 
@@ -356,7 +356,7 @@ AddLayer:
 
         Try
             Call location.PutCoords(position.longitude, position.latitude)
-            location.SpatialReference = Nothing
+            location.SpatialReference = m_WGS84
             Dim extentWGS84 As IEnvelope = location.Envelope
             Call extentWGS84.Expand(0.0001, 0.0001, False)
 

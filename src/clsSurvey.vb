@@ -73,7 +73,7 @@ Public Class clsSurvey
                     Next
                 Next
                 ' Cancelling returns before anything is changed.
-                If frm.ShowDialog = Windows.Forms.DialogResult.Cancel Then Exit Sub
+                If frm.ShowDialog = Windows.Forms.DialogResult.Cancel Then frm.Dispose() : Exit Sub
 
                 For Each itm In frm.ListBox1.SelectedItems
                     If itm.ToString = "RealTime Properties" Then
@@ -92,9 +92,12 @@ Public Class clsSurvey
                         Next
                     End If
                 Next
+                frm.Dispose()
             Else 'Or input a survey
-                ' Existing forms are dropped when a survey is loaded.
+                ' Existing forms are dropped when a survey is loaded, and the first loaded form
+                ' becomes the active one.
                 m_FormCollection = New Collection
+                m_ActiveForm = Nothing
 
                 'Get realTime object
                 m_clsRealTime.Dispose() : m_clsRealTime = Nothing
@@ -208,7 +211,7 @@ Public Class clsSurvey
             Form_AddExisting(ThisTemp) 'add the object with the new name
 
             'Update buttons that reference this Survey
-            Button_Rename(oldName, newName)
+            Button_Rename(oldName, ThisTemp.Text)
             m_UpdateToolbarCombobox = True
             Return ThisTemp.Text
         Catch ex As Exception

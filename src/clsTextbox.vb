@@ -87,9 +87,9 @@ Public Class clsTextbox : Inherits TextBox
             thisElement.Add(New XAttribute("width", Width))
             thisElement.Add(New XAttribute("height", Height))
 
-            ' The colour is stored by its known-colour name so that Color.FromName can read it
-            ' back.
-            thisElement.Add(New XAttribute("color", ForeColor.ToKnownColor.ToString))
+            ' The colour is stored by its HTML name or #RRGGBB value so that ColorTranslator can read
+            ' it back.
+            thisElement.Add(New XAttribute("color", ColorTranslator.ToHtml(ForeColor)))
 
             ' The font is written as a converter string that ParseFromXML reads back with the same
             ' converter.
@@ -117,7 +117,7 @@ Public Class clsTextbox : Inherits TextBox
             If Not e.Attribute("width") Is Nothing Then Width = CInt(e.Attribute("width").Value)
             If Not e.Attribute("height") Is Nothing Then Height = CInt(e.Attribute("height").Value)
 
-            If Not e.Attribute("color") Is Nothing Then ForeColor = Drawing.Color.FromName(e.Attribute("color").Value)
+            If Not e.Attribute("color") Is Nothing Then ForeColor = ColorTranslator.FromHtml(e.Attribute("color").Value)
 
             Dim converter As System.ComponentModel.TypeConverter = System.ComponentModel.TypeDescriptor.GetConverter(GetType(System.Drawing.Font))
             If Not e.Attribute("font") Is Nothing Then Font = converter.ConvertFromString(e.Attribute("font").Value)
@@ -152,8 +152,10 @@ Public Class clsTextbox : Inherits TextBox
     End Function
 
     ''' <summary>
-    ''' The check is made on the current text with the new character added at the end. For example,
-    ''' with a range of 0 to 100 and text "10", typing "5" gives "105", which is rejected.
+    ''' The check is made on the text as it would be with the new character typed over the selection.
+    ''' For example, with a range of 0 to 100 and text "10", typing "5" at the end gives "105", which
+    ''' is rejected. The minimum is checked only once the text is as long as the minimum, so with a
+    ''' range of 10 to 100 the "5" of "50" can be typed.
     ''' </summary>
     Private Sub clsTextbox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         Try
@@ -161,7 +163,7 @@ Public Class clsTextbox : Inherits TextBox
             If e.KeyChar = Chr(Keys.Back) Then Exit Sub
             If m_ValueRangeMax = m_ValueRangeMin Then Exit Sub
 
-            Dim aVal As String = Text & e.KeyChar.ToString 'Text + new character
+            Dim aVal As String = Text.Remove(SelectionStart, SelectionLength).Insert(SelectionStart, e.KeyChar.ToString) 'Text with the new character
 
             'Verify it is numeric
             If Not IsNumeric(aVal) Then
@@ -170,7 +172,7 @@ Public Class clsTextbox : Inherits TextBox
             End If
 
             'Verify that it is within its range
-            If CDbl(aVal) > m_ValueRangeMax Or CDbl(aVal) < m_ValueRangeMin Then e.Handled = True
+            If CDbl(aVal) > m_ValueRangeMax Or (CDbl(aVal) < m_ValueRangeMin And aVal.Length >= m_ValueRangeMin.ToString.Length) Then e.Handled = True
         Catch ex As Exception
             Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod().Name, False)
         End Try

@@ -576,6 +576,8 @@ Public Class frmSurveyEditor
 
 #Region "Control Form Events"
     Private Sub tbxControlText_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbxControlText.Leave
+        ' With no survey, form or control chosen there is nothing to name.
+        If m_clsSurvey Is Nothing OrElse m_clsSurvey.ActiveForm Is Nothing OrElse m_clsSurvey.ActiveForm.ActiveControl_Survey Is Nothing Then Exit Sub
         ' Buttons have no editable text in this panel.
         If TypeOf (m_clsSurvey.ActiveForm.ActiveControl_Survey) Is Button Then Exit Sub
 
@@ -682,8 +684,8 @@ Public Class frmSurveyEditor
             If openFD.ShowDialog <> System.Windows.Forms.DialogResult.OK Then Exit Sub
             If openFD.FileName Is Nothing Or openFD.FileName = System.String.Empty Then Exit Sub
 
-            ' GDI+ keeps the image file open for as long as this image is in use.
-            pbxGraphic.BackgroundImage = Image.FromFile(openFD.FileName)
+            ' Read from memory, so the image file is not held open while the image is in use.
+            pbxGraphic.BackgroundImage = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(openFD.FileName)))
 
             m_clsSurvey.ActiveForm.ToolGraphic = pbxGraphic.BackgroundImage
 

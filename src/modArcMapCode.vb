@@ -124,12 +124,14 @@ Module modArcMapCode
 
             Do Until aString Is Nothing
                 Try
-                    ' The text before the first "-" is parsed as the date, matching the "<time> -
-                    ' <entry>" lines written by File_WriteToLog. Lines with no "-", and lines
-                    ' whose prefix does not parse, are dropped. This includes continuation lines
-                    ' of multi-line messages and entries written without a timestamp.
-                    If aString.Contains("-") Then
-                        entryDateText = aString.Split("-")(0)
+                    ' The text before the first " - ", less its ".<milliseconds>" suffix, is
+                    ' parsed as the date, matching the "<time>.<ms> - <entry>" lines written by
+                    ' File_WriteToLog. Lines with no " - ", and lines whose prefix does not parse,
+                    ' are dropped. This includes continuation lines of multi-line messages and
+                    ' entries written without a timestamp.
+                    If aString.Contains(" - ") Then
+                        entryDateText = aString.Substring(0, aString.IndexOf(" - "))
+                        entryDateText = entryDateText.Substring(0, entryDateText.LastIndexOf("."))
                         entryDate = Convert.ToDateTime(entryDateText)
                         If entryDate.CompareTo(cutOffDate) >= 0 Then TextWriter.WriteLine(aString)
                     End If
@@ -628,7 +630,7 @@ Module modArcMapCode
         End Try
     End Sub
     ''' <summary>
-    ''' Magenta symbols: 4-point markers for points and 1-point lines for esriGeometryLine. Other
+    ''' Magenta symbols: 4-point markers for points and 1-point lines for lines and polylines. Other
     ''' shape types get the renderer with no symbol set here.
     ''' </summary>
     Public Sub FeatureLayer_SetColor(ByRef layer As ESRI.ArcGIS.Carto.IFeatureLayer)
@@ -656,7 +658,7 @@ Module modArcMapCode
             Select Case layer.FeatureClass.ShapeType
                 Case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPoint
                     pRenderer.Symbol = pMarkerSymbol
-                Case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryLine
+                Case ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryLine, ESRI.ArcGIS.Geometry.esriGeometryType.esriGeometryPolyline
                     pRenderer.Symbol = pLineSymbol
             End Select
 
@@ -982,7 +984,7 @@ Module modArcMapCode
     End Sub
     Public Sub Combobox_Select(ByVal formName As String)
         Dim pCBCommand As ESRI.ArcGIS.esriSystem.UID = Nothing
-        Dim pCBCombo As ComboBox = Nothing
+        Dim pCBCombo As cboActiveSurvey = Nothing
         Dim pCommandBar As ESRI.ArcGIS.Framework.ICommandBar = Nothing
 
         Try
@@ -992,10 +994,10 @@ Module modArcMapCode
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
             pCBCommand.Value = "MELDENIX_FentaNor_cboActiveSurvey"
-            pCBCombo = pCommandBar.Find(pCBCommand, False)
-            ' Items.Contains compares with Equals, so this selects only when the items are strings
-            ' equal to formName.
-            If pCBCombo.Items.Contains(formName) Then pCBCombo.SelectedItem = formName
+            pCBCombo = ESRI.ArcGIS.Desktop.AddIns.AddIn.FromID(Of cboActiveSurvey)(pCBCommand.Value)
+            ' Selects the item whose caption is formName, if the list holds one.
+            Dim pCBItem = pCBCombo.Items.FirstOrDefault(Function(i) i.Caption = formName)
+            If pCBItem IsNot Nothing Then pCBCombo.Select(pCBItem.Cookie)
 
         Catch ex As Exception
             Call Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
@@ -1272,7 +1274,10 @@ ImageSaved:
 
             Using tempStream As MemoryStream = New MemoryStream(bytes)
                 tempStream.Position = 0
-                returnBitmap = Image.FromStream(tempStream)
+                ' A copy, because an image read from a stream needs the stream for its lifetime.
+                Using streamImage As Image = Image.FromStream(tempStream)
+                    returnBitmap = New Bitmap(streamImage)
+                End Using
             End Using
 
             Return returnBitmap
@@ -1295,15 +1300,17 @@ ImageSaved:
 
             Dim x As Integer
             Dim y As Integer
+            ' The pixels are counted from the map window's corner, which sits here on the screen.
+            Dim aWindow As Drawing.Rectangle = Document_GetActiveScreenCordinates()
             pDisplayTransform.FromMapPoint(CType(My.ArcMap.Document.FocusMap, ESRI.ArcGIS.Carto.IActiveView).Extent.LowerLeft, x, y)
 
-            aRectangle.Left = 50
-            aRectangle.Top = 500
+            aRectangle.Left = aWindow.Left + x
+            aRectangle.Bottom = aWindow.Top + y
 
             pDisplayTransform.FromMapPoint(pScreenDisplay.ClipEnvelope.UpperRight, x, y)
 
-            aRectangle.Right = 300
-            aRectangle.Bottom = 50
+            aRectangle.Right = aWindow.Left + x
+            aRectangle.Top = aWindow.Top + y
 
             ' With LockTheWindow False, the clip is set to the desktop window, which leaves the
             ' whole screen open to the cursor.
@@ -1486,16 +1493,16 @@ ImageSaved:
 
             'Collect the distinct workspaces of all forms
             For Each aForm In m_clsSurvey.Forms
-                ' A form without a feature class leaves aPath as the previous form set it, and the
-                ' Contains check keeps each workspace only once. Each workspace is therefore
-                ' backed up a single time.
+                ' A form without a feature class leaves aPath as the previous form set it, or
+                ' empty before the first workspace, which is not listed; the Contains check keeps
+                ' each workspace only once. Each workspace is therefore backed up a single time.
                 FeatureClass_GetPath(aForm.FeatureClass, aPath, aName)
-                If Not pathList.Contains(aPath) Then pathList.Add(aPath)
+                If aPath <> "" And Not pathList.Contains(aPath) Then pathList.Add(aPath)
             Next
 
             For Each aPath In pathList
                 If Directory.Exists(aPath) Then
-                    backupPath = aPath
+                    backupPath = aPath & backupSuffix
                     If aPath.ToLower.EndsWith(".gdb") Then backupPath = aPath.Substring(0, aPath.LastIndexOf(".")) & backupSuffix & ".gdb"
                     CopyDirectory(aPath, backupPath)
                     message = message & vbTab & backupPath & vbCrLf
@@ -1519,9 +1526,9 @@ ImageSaved:
         End Try
     End Sub
     ''' <summary>
-    ''' Recursive copy that never overwrites; lock files are left out. Errors while listing or
-    ''' copying are swallowed, so a partly copied tree gives no report. A source folder that cannot
-    ''' be listed leaves an empty destination folder.
+    ''' Recursive copy that never overwrites; lock files are left out. A failed file copy is
+    ''' reported and ends the copy of that folder's files; errors while listing are swallowed. A
+    ''' source folder that cannot be listed leaves an empty destination folder.
     ''' </summary>
     Private Sub CopyDirectory(ByVal sOriginal As String, ByVal sDestination As String)
         Dim sourceDirectory As New DirectoryInfo(sOriginal)
@@ -1547,6 +1554,7 @@ ImageSaved:
                 End If
             Next
         Catch ex As Exception
+            Call Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
 
         Try
@@ -2270,9 +2278,10 @@ ImageSaved:
         request.Method = System.Net.WebRequestMethods.Ftp.GetFileSize
         Try
             Dim response As System.Net.FtpWebResponse = request.GetResponse()
+            response.Close()
         Catch ex As System.Net.WebException
             Dim response As System.Net.FtpWebResponse = ex.Response
-            If System.Net.FtpStatusCode.ActionNotTakenFileUnavailable = response.StatusCode Then Return False
+            If response IsNot Nothing AndAlso System.Net.FtpStatusCode.ActionNotTakenFileUnavailable = response.StatusCode Then Return False
         End Try
         Return True
     End Function
@@ -2284,13 +2293,12 @@ ImageSaved:
     ''' Cancelling the prompt leaves the cursor free.
     ''' </summary>
     Public Sub Window_Lock(Optional ByVal promptUser As Boolean = True)
-        LockTheWindow = True 'screen refresh draws on map
-
         Try
             Dim aMessage As String = "Lock Cursor to Map: Cursor is confined to the map window and all point observations are geo-referenced to the most recent GPS location. PRESS ALT-TAB TO RELEASE."
             If promptUser Then
                 If MessageBox.Show(aMessage, "Lock Cursor to Map", MessageBoxButtons.OKCancel) = Windows.Forms.DialogResult.Cancel Then Exit Sub
             End If
+            LockTheWindow = True 'screen refresh draws on map
 
             Dim pCBCommand As ESRI.ArcGIS.esriSystem.UID
             Dim pCBTool As ESRI.ArcGIS.Framework.ICommandBars

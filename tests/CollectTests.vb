@@ -45,6 +45,9 @@ Public Class CollectTests
                  editor.Close()
                  App().Commands(FentaNor.My.ThisAddIn.IDs.cboActiveSurvey).Command.HostUpdate()
                  Assert.Equal(2, m_ShapeDimension)
+                 Combobox_Select("Points")
+                 Assert.Same(survey.Form("Points"), survey.ActiveForm)
+                 Assert.Equal(0, m_ShapeDimension)
              End Sub)
     End Sub
 

@@ -4,6 +4,7 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Display
 
 Public Class GpsTests
+    Private Declare Function GetClipCursor Lib "user32" (ByRef lpRect As RECT) As Integer
 
     Private Shared Function PointSurvey(Optional realTime As XElement = Nothing) As clsSurvey
         Dim survey As New clsSurvey
@@ -135,8 +136,19 @@ Public Class GpsTests
                      Dim seen = Answering(AddressOf lock.HostClick, Sub(f) f.DialogResult = DialogResult.Cancel)
                      Assert.StartsWith("Lock Cursor to Map", seen.Single())
                      Assert.Null(App().CurrentTool)
+                     Assert.False(LockTheWindow)
                      Answering(AddressOf lock.HostClick, Sub(f) f.DialogResult = DialogResult.OK)
                      Assert.Same(App().Commands(FentaNor.My.ThisAddIn.IDs.toolCollectData), App().CurrentTool)
+
+                     ' A refresh of the locked map clips the cursor to the map window.
+                     ActiveView_Refreshed()
+                     Dim clip As RECT
+                     GetClipCursor(clip)
+                     Dim window = Document_GetActiveScreenCordinates()
+                     Assert.InRange(clip.Left, window.Left - 1, window.Left + 1)
+                     Assert.InRange(clip.Top, window.Top - 1, window.Top + 1)
+                     Assert.InRange(clip.Right, window.Right - 1, window.Right + 1)
+                     Assert.InRange(clip.Bottom, window.Bottom - 1, window.Bottom + 1)
                  Finally
                      LockTheWindow = False
                      Window_UnLock()

@@ -46,15 +46,24 @@ Public Class HostTests
     <Fact>
     Public Sub CleanLogKeepsTheLastSevenDays()
         OnUi(Sub()
-                 Dim log = Path.GetTempFileName()
-                 File.WriteAllLines(log, {DateTime.Now.AddDays(-10) & ".5 - old entry",
-                                          DateTime.Now.AddDays(-1) & ".5 - new entry",
-                                          "continuation without a date"})
-                 File_CleanLog(7, log)
-                 Dim lines = File.ReadAllLines(log)
-                 Assert.StartsWith("FentaNor LogFile Starting: ", lines(0))
-                 Assert.Contains(lines, Function(l) l.EndsWith("new entry"))
-                 Assert.DoesNotContain(lines, Function(l) l.EndsWith("old entry") OrElse l.StartsWith("continuation"))
+                 Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+                 Try
+                     ' A 12-hour clock puts the milliseconds after AM/PM; Swedish dates use hyphens.
+                     For Each name In {culture.Name, "en-US", "sv-SE"}
+                         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
+                         Dim log = Path.GetTempFileName()
+                         File.WriteAllLines(log, {DateTime.Now.AddDays(-10) & ".5 - old entry",
+                                                  DateTime.Now.AddDays(-1) & ".5 - new entry",
+                                                  "continuation without a date"})
+                         File_CleanLog(7, log)
+                         Dim lines = File.ReadAllLines(log)
+                         Assert.StartsWith("FentaNor LogFile Starting: ", lines(0))
+                         Assert.Contains(lines, Function(l) l.EndsWith("new entry"))
+                         Assert.DoesNotContain(lines, Function(l) l.EndsWith("old entry") OrElse l.StartsWith("continuation"))
+                     Next
+                 Finally
+                     Threading.Thread.CurrentThread.CurrentCulture = culture
+                 End Try
              End Sub)
     End Sub
 End Class

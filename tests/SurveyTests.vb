@@ -7,7 +7,7 @@ Public Class SurveyTests
         form.FeatureClassPath = "survey.gdb\observations"
         form.RelativePath = True
         form.Controls.Add(New clsTextbox With {.FieldName = "Notes", .DefaultValue = "none"})
-        form.Controls.Add(New clsCombobox With {.FieldName = "Habitat"})
+        form.Controls.Add(New clsCombobox With {.FieldName = "Habitat", .DefaultValue = "W"})
         survey.RealTime.PanZonePct = "80"
         survey.RealTime.AutoStartLog = "False"
         Return survey
@@ -24,10 +24,16 @@ Public Class SurveyTests
                  Assert.Equal("Notes", form.Controls.OfType(Of clsTextbox).Single().FieldName)
                  Assert.Equal("none", form.Controls.OfType(Of clsTextbox).Single().DefaultValue)
                  Assert.Equal("Habitat", form.Controls.OfType(Of clsCombobox).Single().FieldName)
+                 Assert.Equal("W", form.Controls.OfType(Of clsCombobox).Single().DefaultValue)
                  Assert.Equal({"COUNT:", "ID:", "SPECIES:", "xxx"}, form.Controls.OfType(Of clsLabel).Select(Function(l) l.Text).OrderBy(Function(t) t, StringComparer.Ordinal))
                  Assert.Equal(2, form.Controls.OfType(Of clsListbox).Count)
                  Assert.Equal("80", copy.RealTime.PanZonePct)
                  Assert.Equal("False", copy.RealTime.AutoStartLog)
+
+                 Dim other As New clsSurvey
+                 other.Form_AddNew().Text = "Other"
+                 copy.ParseFromXML(other.XMLElement())
+                 Assert.Same(copy.Form("Other"), copy.ActiveForm)
              End Sub)
     End Sub
 
@@ -47,6 +53,19 @@ Public Class SurveyTests
                  Assert.Equal(0.0, box.ValueRangeMin)
                  Assert.Equal(100.0, box.ValueRangeMax)
                  Assert.Equal("1", box.DefaultValue.ToString)
+
+                 Dim typed = Function(text As String, start As Integer, length As Integer, key As Char)
+                                 box.Text = text
+                                 box.Select(start, length)
+                                 Dim press As New KeyPressEventArgs(key)
+                                 Raise(box, "OnKeyPress", press)
+                                 Return Not press.Handled
+                             End Function
+                 box.ValueRangeMin = 10
+                 Assert.True(typed("", 0, 0, "5"c))
+                 Assert.True(typed("50", 0, 2, "7"c))
+                 Assert.False(typed("5", 0, 0, "0"c))
+                 Assert.False(typed("10", 2, 0, "5"c))
              End Sub)
     End Sub
 
@@ -116,6 +135,9 @@ Public Class SurveyTests
                  m_frmSurveyEditor = editor
                  editor.Show()
                  editor.lbxForms.SelectedItem = "Form2"
+                 ' As after the form's chosen control is deleted.
+                 m_clsSurvey.ActiveForm.ActiveControl_Survey = Nothing
+                 Raise(editor.tbxControlText, "OnLeave", EventArgs.Empty)
                  editor.tbxFrmName.Text = "A"
                  Raise(editor.tbxFrmName, "OnLeave", EventArgs.Empty)
                  Assert.Equal({"A", "Form1"}, editor.lbxForms.Items.Cast(Of String))
@@ -130,19 +152,41 @@ Public Class SurveyTests
     End Sub
 
     <Fact>
+    Public Sub ARenameOntoATakenNameMovesTheFormsButtonToTheNameItGets()
+        OnUi(Sub()
+                 App()
+                 Dim survey As New clsSurvey
+                 survey.Form_AddNew()
+                 survey.Form_AddNew()
+                 Button_Create("Form2", Nothing, FentaNor.My.ThisAddIn.IDs.btnCollectData, -1)
+                 Assert.Equal("Form11", survey.Form_Rename("Form2", "Form1"))
+                 Assert.NotEqual(-1, Button_DeleteByTag("Form11"))
+             End Sub)
+    End Sub
+
+    <Fact>
     Public Sub BackupCopiesEachWorkspaceAndItsVoiceFolder()
         OnUi(Sub()
                  App()
                  Directory.CreateDirectory(Path.Combine(Folder, "voice"))
                  File.WriteAllText(Path.Combine(Folder, "voice", "note.wav"), "")
-                 m_clsSurvey = NewSurvey()
+                 Directory.CreateDirectory(Path.Combine(Folder, "shapes"))
+                 Dim shapes = CType(New ESRI.ArcGIS.DataSourcesFile.ShapefileWorkspaceFactory().OpenFromFile(Path.Combine(Folder, "shapes"), 0), IFeatureWorkspace)
+                 shapes.CreateFeatureClass("points", FeatureClass_GetFromPath("survey.gdb\observations", True).Fields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
+                 Dim survey As New clsSurvey
+                 survey.Form_AddNew()
+                 survey.Form_AddNew().FeatureClassPath = "survey.gdb\observations"
+                 survey.Form_AddNew().FeatureClassPath = "shapes\points.shp"
+                 m_clsSurvey = survey
                  Dim seen = Answering(AddressOf Survey_Backup)
                  Dim lines = seen.Single().Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
                  Assert.Equal("Saved Survey Data To:", lines(0))
-                 Dim gdbCopy = lines(1).Trim(), voiceCopy = lines(2).Trim()
+                 Dim gdbCopy = lines(1).Trim(), voiceCopy = lines(2).Trim(), shapesCopy = lines(3).Trim()
                  Assert.Matches("survey_\d{8}_\d{6}\.gdb$", gdbCopy)
                  Assert.True(File.Exists(gdbCopy.Replace("\", "/") & "/observations.xml"))
                  Assert.True(File.Exists(voiceCopy.Replace("\", "/") & "/note.wav"))
+                 Assert.Matches("shapes_\d{8}_\d{6}$", shapesCopy)
+                 Assert.True(File.Exists(shapesCopy.Replace("\", "/") & "/points.shp"))
              End Sub)
     End Sub
 End Class

@@ -36,11 +36,21 @@ Public Class VoiceTests
     End Sub
 
     <Fact>
-    Public Sub StoppingWithoutADeviceFails()
+    Public Sub StoppingFailsWithoutADeviceOrWhenTheRecordingIsNotSaved()
         OnUi(Sub()
                  Using recorder As New clsVoiceRecorder
                      Assert.False(recorder.Audio_Stop())
                  End Using
+                 Using recorder As New clsVoiceRecorder
+                     Dim unsaved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "note.wav")
+                     recorder.Audio_Load(unsaved)
+                     recorder.Text = unsaved
+                     recorder.Audio_Record()
+                     Pump(1200)
+                     Assert.False(recorder.Audio_Stop())
+                     Assert.False(File.Exists(unsaved))
+                 End Using
+                 Call New clsWAV().WAVClose()
              End Sub)
     End Sub
 End Class

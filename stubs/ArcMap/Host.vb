@@ -51,6 +51,7 @@ Public NotInheritable Class Host
         For Each e In arcMap.Elements(ns + "Commands").Elements()
             Dim command = Create(asm, prefix, e), id = CStr(e.Attribute("id")), picture = CStr(e.Attribute("image"))
             picture = If(picture Is Nothing, Nothing, Path.Combine(folder, picture.Replace("\"c, "/"c)))
+            AI.AddIn.HostCreated(id, command)
             If command IsNot Nothing Then app.Commands(id) = New HostItem(app, id, command, CStr(e.Attribute("caption")), CStr(e.Attribute("tip")), If(File.Exists(picture), Image.FromFile(picture), Nothing))
         Next
 

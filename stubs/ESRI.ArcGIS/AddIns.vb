@@ -166,6 +166,21 @@ Namespace ESRI.ArcGIS.Desktop.AddIns
         End Sub
     End Class
 
+    ' The add-in's commands that the host created, found by their ids in the manifest.
+    Public NotInheritable Class AddIn
+        Private Shared ReadOnly s_Created As New Dictionary(Of String, Object)
+
+        Public Shared Function FromID(Of T As Class)(addInID As String) As T
+            Dim found As Object = Nothing
+            s_Created.TryGetValue(addInID, found)
+            Return TryCast(found, T)
+        End Function
+
+        Public Shared Sub HostCreated(addInID As String, instance As Object)
+            s_Created(addInID) = instance
+        End Sub
+    End Class
+
     Public MustInherit Class Extension
         Protected Overridable Sub OnStartup()
         End Sub

@@ -1,6 +1,6 @@
 /* Stand-in for user32.dll on Linux: the window functions the add-in declares, on the X11 windows
-   that Mono's WinForms hands out as handles. ClipCursor only records the rectangle: the cursor is
-   not confined. */
+   that Mono's WinForms hands out as handles. ClipCursor only records the rectangle, which
+   GetClipCursor reads back: the cursor is not confined. */
 #include <X11/Xlib.h>
 
 typedef struct { int left, top, right, bottom; } RECT;
@@ -28,5 +28,12 @@ int GetWindowRect(unsigned long hwnd, RECT *r)
 int ClipCursor(const RECT *r)
 {
     clip = r ? *r : (RECT){ 0, 0, 0, 0 };
+    return 1;
+}
+
+int GetClipCursor(RECT *r)
+{
+    if (!r) return 0;
+    *r = clip;
     return 1;
 }
