@@ -1,4 +1,4 @@
-' Jobs 5, 6, 8: choosing the active form, collecting features with the tool, editing them.
+' Choosing the active form, collecting features with the tool, editing them.
 Public Class CollectTests
 
     Private Shared Function Survey() As clsSurvey

@@ -1,4 +1,4 @@
-' Jobs 7, 10, 11, 12: collecting at the GPS position, locking the map, the real-time properties,
+' Collecting at the GPS position, locking the map, the real-time properties,
 ' the pan window and the position log.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Display

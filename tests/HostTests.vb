@@ -1,4 +1,4 @@
-' Job 1, 14, 15, 17: the add-in starts in the host, its toolbar runs commands, About, Help, the log.
+' The add-in starts in the host, its toolbar runs commands, About, Help, the log.
 Public Class HostTests
 
     <Fact>

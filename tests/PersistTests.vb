@@ -1,4 +1,4 @@
-' Job 16: the survey is saved in the map document and restored when the document opens.
+' The survey is saved in the map document and restored when the document opens.
 Public Class PersistTests
 
     ''' <summary>Opens the saved document again and hands the extension its stream, as ArcMap does.</summary>

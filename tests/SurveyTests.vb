@@ -1,4 +1,4 @@
-' Jobs 2, 3, 4, 13: the survey's XML, the editor's field binding, import, export and backup.
+' The survey's XML, the editor's field binding, import, export and backup.
 Public Class SurveyTests
 
     Private Shared Function NewSurvey() As clsSurvey

@@ -1,4 +1,4 @@
-' Job 9: the voice note of a point form is recorded while the form waits, and stored with it.
+' The voice note of a point form is recorded while the form waits, and stored with it.
 Public Class VoiceTests
 
     <Fact>
