@@ -545,7 +545,6 @@ Module modArcMapCode
         Dim aFeatureClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim newPath As String = ""
         Dim newName As String = aPath
-        Dim pFeatureClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim pFeatureWorkspace As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace
         Dim pWorkspaceFactory As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
         Dim pTemplate As String
@@ -584,8 +583,7 @@ Module modArcMapCode
             pFeatureWorkspace = pWorkspaceFactory.OpenFromFile(newPath, 0)
 
             'Open FeatureClass
-            pFeatureClass = pFeatureWorkspace.OpenFeatureClass(newName)
-            aFeatureClass = pFeatureClass
+            aFeatureClass = pFeatureWorkspace.OpenFeatureClass(newName)
         Catch
             aFeatureClass = Nothing
         End Try
@@ -992,8 +990,7 @@ Module modArcMapCode
             If pCommandBar Is Nothing Then Exit Sub
 
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand.Value = "MELDENIX_FentaNor_cboActiveSurvey"
+            pCBCommand.Value = My.ThisAddIn.IDs.cboActiveSurvey
             pCBCombo = ESRI.ArcGIS.Desktop.AddIns.AddIn.FromID(Of cboActiveSurvey)(pCBCommand.Value)
             ' Selects the item whose caption is formName, if the list holds one.
             Dim pCBItem = pCBCombo.Items.FirstOrDefault(Function(i) i.Caption = formName)
@@ -1021,7 +1018,6 @@ Module modArcMapCode
             If pCommandBar Is Nothing Then Exit Sub
 
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand = New ESRI.ArcGIS.esriSystem.UID
             pCBCommand.Value = uid
             If index > -1 Then
                 pCBItem = pCommandBar.Add(pCBCommand, index)
@@ -1043,7 +1039,6 @@ Module modArcMapCode
         Dim pCBCommand As ESRI.ArcGIS.esriSystem.UID = Nothing
         Dim pCBItem As ESRI.ArcGIS.Framework.ICommandItem = Nothing
         Dim pCommandBar As ESRI.ArcGIS.Framework.ICommandBar = Nothing
-        Dim collName As String = "MELDENIX_FentaNor_btnCollectData"
         Dim shapeDimension As String
 
         Try
@@ -1053,8 +1048,7 @@ Module modArcMapCode
             If pCommandBar Is Nothing Then Exit Sub
 
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand.Value = "MELDENIX_FentaNor_toolCollectData"
+            pCBCommand.Value = My.ThisAddIn.IDs.toolCollectData
             pCBItem = pCommandBar.Find(pCBCommand, False)
             pCBItem.FaceID = ESRI.ArcGIS.ADF.COMSupport.OLE.GetIPictureDispFromBitmap(aGraphic)
 
@@ -1089,7 +1083,6 @@ Module modArcMapCode
             If pCommandBar Is Nothing Then Exit Sub
 
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand = New ESRI.ArcGIS.esriSystem.UID
             pCBCommand.Value = uIDName
             pCBItem = pCommandBar.Find(pCBCommand, False)
 
@@ -1114,7 +1107,6 @@ Module modArcMapCode
             pCommandBar = Toolbar_Find()
             If pCommandBar Is Nothing Then Return -1
 
-            pCBCommand = New ESRI.ArcGIS.esriSystem.UID
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
             pCBCommand.Value = uIDName
             pCBItem = pCommandBar.Find(pCBCommand, False)
@@ -1402,9 +1394,8 @@ ImageSaved:
 
         Try
             aDocument = My.ArcMap.Document
-            Dim aResult As Long = GetWindowRect(aDocument.ActiveView.ScreenDisplay.hWnd, myActiveRectangle)
-            Dim myRectangle As New Rectangle(myActiveRectangle.Left, myActiveRectangle.Top, Math.Abs(myActiveRectangle.Left - myActiveRectangle.Right), Math.Abs(myActiveRectangle.Top - myActiveRectangle.Bottom))
-            Return myRectangle
+            GetWindowRect(aDocument.ActiveView.ScreenDisplay.hWnd, myActiveRectangle)
+            Return New Rectangle(myActiveRectangle.Left, myActiveRectangle.Top, Math.Abs(myActiveRectangle.Left - myActiveRectangle.Right), Math.Abs(myActiveRectangle.Top - myActiveRectangle.Bottom))
         Catch ex As Exception
             Return Drawing.Rectangle.Empty
         End Try
@@ -1592,7 +1583,7 @@ ImageSaved:
             pSpatialFilter.GeometryField = pSpatialJoinFC.ShapeFieldName
             pSpatialFilter.SpatialRel = ESRI.ArcGIS.Geodatabase.esriSpatialRelEnum.esriSpatialRelIntersects
 
-            'isntantiate the feature cursor
+            'instantiate the feature cursor
             pFeatureCursor = pSpatialJoinFC.Search(pSpatialFilter, True)
             pSpatialFeature = pFeatureCursor.NextFeature()
             If pSpatialFeature Is Nothing Then Exit Sub
@@ -2306,7 +2297,7 @@ ImageSaved:
 
             pCBTool = My.ArcMap.Application.Document.CommandBars
             pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand.Value = "MELDENIX_FentaNor_toolCollectData"
+            pCBCommand.Value = My.ThisAddIn.IDs.toolCollectData
             pToolbar = pCBTool.Find(pCBCommand, False, False)
             My.ArcMap.Application.CurrentTool = pToolbar
 
