@@ -43,29 +43,29 @@ Public Class cboActiveSurvey
             If m_clsSurvey Is Nothing Then Exit Sub
             If m_clsSurvey.ActiveForm Is Nothing Then Exit Sub
 
-            Dim pToolText As String
-            pToolText = m_clsSurvey.ActiveForm.Text
+            Dim pActiveFormText As String
+            pActiveFormText = m_clsSurvey.ActiveForm.Text
 
-            Dim pToolIndex As Integer = -1
-            Dim pList As New ArrayList
+            Dim pSelectIndex As Integer = -1
+            Dim pFormNames As New ArrayList
 
             For Each lform As clsForm In m_clsSurvey.Forms
-                pList.Add(lform.Text)
+                pFormNames.Add(lform.Text)
             Next
 
-            pList.Sort()
+            pFormNames.Sort()
 
-            For Each pToolName In pList
+            For Each pFormName In pFormNames
                 ' The first sorted item is selected unless a later text matches the active form.
                 ' For forms C, A, B with B active: A is taken first, then B replaces it.
-                If pToolName.ToString = pToolText Or pToolIndex = -1 Then
-                    pToolIndex = Add(pToolName.ToString)
+                If pFormName.ToString = pActiveFormText Or pSelectIndex = -1 Then
+                    pSelectIndex = Add(pFormName.ToString)
                 Else
-                    Add(pToolName.ToString)
+                    Add(pFormName.ToString)
                 End If
-            Next pToolName
+            Next pFormName
 
-            If pToolIndex > -1 Then Me.Select(pToolIndex)
+            If pSelectIndex > -1 Then Me.Select(pSelectIndex)
 
         Catch ex As Exception
             Error_Catch(ex, Reflection.MethodInfo.GetCurrentMethod.Name, False)

@@ -203,17 +203,17 @@ Public Class clsSurvey
     Function Form_Rename(ByVal oldName As String, ByVal newName As String) As String
         'MODIFY THIS FUNCTION IF ADDING ANOTHER PROPERTY TO THIS CLASS THAT HAS A KEY (Like a template)
         Try
-            Dim ThisTemp As clsForm = m_FormCollection.Item(oldName) 'get form with the old name
-            ThisTemp.Text = newName 'rename the object
+            Dim ThisForm As clsForm = m_FormCollection.Item(oldName) 'get form with the old name
+            ThisForm.Text = newName 'rename the object
             ' Text is set first, and the delete uses oldName, so the key being removed is the old
             ' one.
             Form_Delete(oldName) 'delete the object
-            Form_AddExisting(ThisTemp) 'add the object with the new name
+            Form_AddExisting(ThisForm) 'add the object with the new name
 
             'Update buttons that reference this Survey
-            Button_Rename(oldName, ThisTemp.Text)
+            Button_Rename(oldName, ThisForm.Text)
             m_UpdateToolbarCombobox = True
-            Return ThisTemp.Text
+            Return ThisForm.Text
         Catch ex As Exception
             Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod().Name, False)
         End Try
