@@ -477,10 +477,8 @@ Public Class clsWAV
 
     Public Function WAVLength() As Long
         Try
-            Dim lngWavLength As String
             i = mciSendString("status voice1 length", flen, 255, 0)
-            lngWavLength = flen.ToString
-            Return Convert.ToInt64(lngWavLength)
+            Return Convert.ToInt64(flen.ToString)
         Catch ex As Exception
             Error_Catch(ex, Reflection.MethodBase.GetCurrentMethod.Name)
             ' Nothing becomes 0 for a Long, so a failed read looks like an empty file.

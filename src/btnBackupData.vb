@@ -15,7 +15,7 @@ Public Class btnBackupData
         End Try
 
         'Set tool back to non-active.
-        ' This was comoing up as enabled after this was run.
+        ' This was coming up as enabled after this was run.
         My.ArcMap.Application.CurrentTool = Nothing
     End Sub
 

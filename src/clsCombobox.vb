@@ -98,8 +98,7 @@ Public Class clsCombobox
         ' An empty default leaves the current selection unchanged.
         If m_DefaultValue = "" Then Exit Sub
 
-        Dim o As Object = Me
-        ValueDescriptionPair_Select(o, m_DefaultValue, False)
+        ValueDescriptionPair_Select(Me, m_DefaultValue, False)
     End Sub
 
     Public Shadows Sub Set_Value(aVal As Object)

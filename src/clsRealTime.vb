@@ -261,7 +261,7 @@ Partial Public Class clsRealTime
                 ' "track" followed by a date.
                 Dim sCurDate As String = sFile.Substring(sFile.Length - 8)
                 If DateTime.TryParseExact(sCurDate, "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, Nothing) = False Then
-                    'The last 8 characters of the file name are not a date so just safe them to the end of the file name
+                    'The last 8 characters of the file name are not a date so just save them to the end of the file name
                     sFile = sFile & sDate
                 Else
                     'At this point, the file is ending in 8 characters and they are a date
@@ -423,8 +423,6 @@ AddLayer:
     End Sub
 
     Public Sub PanWindow_Set(Optional ByVal pEnvelope As IEnvelope = Nothing)
-        Dim sModuleName As String = Reflection.MethodBase.GetCurrentMethod.Name
-
         Try
             ' With no device attached, the rectangle layer is removed instead of drawn.
             If (m_realTimeFeed.Status = esriGpsConnectionStatus.esriGpsConnectionStatusNoDevice) Then

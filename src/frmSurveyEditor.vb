@@ -22,7 +22,6 @@ Public Class frmSurveyEditor
     ''' </summary>
     Public Sub Forms_Load()
         Dim frm As clsForm
-        Dim intIndex As Integer = -1
         Dim intSelectedIndex As Integer = 0
 
         Try
@@ -32,7 +31,7 @@ Public Class frmSurveyEditor
 
             'Add any new forms to the listbox
             For Each frm In m_clsSurvey.Forms
-                intIndex = lbxForms.Items.Add(frm.Text)
+                lbxForms.Items.Add(frm.Text)
             Next
             ' The list is sorted, so a form added after the active one can move it: it is found by name.
             If Not m_clsSurvey.ActiveForm Is Nothing Then intSelectedIndex = Math.Max(0, lbxForms.Items.IndexOf(m_clsSurvey.ActiveForm.Text))
