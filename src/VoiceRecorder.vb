@@ -390,7 +390,6 @@ End Class
 Public Class clsWAV
     Private Declare Ansi Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, ByVal lpstrReturnString As Text.StringBuilder, ByVal uReturnLength As Integer, ByVal hwndCallback As Integer) As Integer
     Private fName As String = "", flen As New Text.StringBuilder(255)
-    Private a As New Text.StringBuilder(255)
 
     Private mssg As New Text.StringBuilder(255)
     Private floc As Long = 0
