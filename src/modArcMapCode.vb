@@ -981,7 +981,6 @@ Module modArcMapCode
         End Try
     End Sub
     Public Sub Combobox_Select(ByVal formName As String)
-        Dim pCBCommand As ESRI.ArcGIS.esriSystem.UID = Nothing
         Dim pCBCombo As cboActiveSurvey = Nothing
         Dim pCommandBar As ESRI.ArcGIS.Framework.ICommandBar = Nothing
 
@@ -989,9 +988,7 @@ Module modArcMapCode
             pCommandBar = Toolbar_Find()
             If pCommandBar Is Nothing Then Exit Sub
 
-            pCBCommand = New ESRI.ArcGIS.esriSystem.UID
-            pCBCommand.Value = My.ThisAddIn.IDs.cboActiveSurvey
-            pCBCombo = ESRI.ArcGIS.Desktop.AddIns.AddIn.FromID(Of cboActiveSurvey)(pCBCommand.Value)
+            pCBCombo = ESRI.ArcGIS.Desktop.AddIns.AddIn.FromID(Of cboActiveSurvey)(My.ThisAddIn.IDs.cboActiveSurvey)
             ' Selects the item whose caption is formName, if the list holds one.
             Dim pCBItem = pCBCombo.Items.FirstOrDefault(Function(i) i.Caption = formName)
             If pCBItem IsNot Nothing Then pCBCombo.Select(pCBItem.Cookie)
@@ -1001,7 +998,6 @@ Module modArcMapCode
         Finally
             pCBCombo = Nothing
             pCommandBar = Nothing
-            pCBCommand = Nothing
         End Try
     End Sub
     ''' <summary>
