@@ -154,8 +154,9 @@ Public Class clsTextbox : Inherits TextBox
     ''' <summary>
     ''' The check is made on the text as it would be with the new character typed over the selection.
     ''' For example, with a range of 0 to 100 and text "10", typing "5" at the end gives "105", which
-    ''' is rejected. The minimum is checked only once the text is as long as the minimum, so with a
-    ''' range of 10 to 100 the "5" of "50" can be typed.
+    ''' is rejected. A value below the minimum is rejected only when a further digit, which makes it at
+    ''' least ten times larger, would pass the maximum, so with a range of 5 to 60 the "1" of "12" can
+    ''' be typed, but with a range of 50 to 100 the "0" of "20" cannot.
     ''' </summary>
     Private Sub clsTextbox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         Try
@@ -172,7 +173,7 @@ Public Class clsTextbox : Inherits TextBox
             End If
 
             'Verify that it is within its range
-            If CDbl(aVal) > m_ValueRangeMax Or (CDbl(aVal) < m_ValueRangeMin And aVal.Length >= m_ValueRangeMin.ToString.Length) Then e.Handled = True
+            If CDbl(aVal) > m_ValueRangeMax Or (CDbl(aVal) < m_ValueRangeMin And CDbl(aVal) * 10 > m_ValueRangeMax) Then e.Handled = True
         Catch ex As Exception
             Error_Catch(ex, System.Reflection.MethodBase.GetCurrentMethod().Name, False)
         End Try

@@ -64,8 +64,12 @@ Public Class SurveyTests
                  box.ValueRangeMin = 10
                  Assert.True(typed("", 0, 0, "5"c))
                  Assert.True(typed("50", 0, 2, "7"c))
-                 Assert.False(typed("5", 0, 0, "0"c))
+                 Assert.True(typed("5", 0, 0, "0"c))
                  Assert.False(typed("10", 2, 0, "5"c))
+                 box.ValueRangeMin = 5
+                 Assert.True(typed("", 0, 0, "1"c))
+                 box.ValueRangeMin = 50
+                 Assert.False(typed("2", 1, 0, "0"c))
              End Sub)
     End Sub
 
